@@ -13,7 +13,7 @@ if [ ! -f "$local/cert.pem" ]; then
   openssl x509 -req -days 365 -in "$local/cert.csr" -CA "$local/ca.pem" -CAkey "$local/ca.key" -CAcreateserial \
     -extfile <(printf 'subjectAltName=DNS:dradeno.net') -out "$local/cert.pem" 2>/dev/null
 fi
-cert-sync --user "$local/ca.pem" -clp:NoSummary
+cert-sync --user "$local/ca.pem" >/dev/null
 listener=~/.config/.mono/httplistener
 mkdir -p "$listener"
 openssl x509 -in "$local/cert.pem" -outform DER -out "$listener/443.cer"
