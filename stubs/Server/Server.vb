@@ -23,14 +23,13 @@ Module Server
             Dim context = listener.GetContext()
             Dim response = context.Response
             Dim body As Byte()
+            response.ContentType = "text/html; charset=utf-8"
             Select Case context.Request.Url.AbsolutePath
                 Case "/downloadmanager/start.php"
                     body = Page("<p id='language'></p><script>document.getElementById('language').innerHTML = window.external.getLanguage();</script>" &
                                 "<button onclick='window.external.downloadFile(""https://dradeno.net/downloadmanager/setup.exe"", """ & hash & """)'>Download</button>" & CloseButton)
-                    response.ContentType = "text/html; charset=utf-8"
                 Case "/downloadmanager/info.php"
                     body = Page("<button onclick='window.external.restartProgram()'>Install again</button>" & CloseButton)
-                    response.ContentType = "text/html; charset=utf-8"
                 Case "/downloadmanager/setup.exe"
                     body = installer
                     response.ContentType = "application/octet-stream"
