@@ -44,7 +44,7 @@ Public Class Form1
         Dim BytesReceived As Double = Double.Parse(e.BytesReceived.ToString)
         Dim TotalToReceive As Double = Double.Parse(e.TotalBytesToReceive.ToString)
         Dim Percentage As Double = BytesReceived / TotalToReceive * 100
-        ProgressBar1.Value = Integer.Parse(Math.Truncate(Percentage).ToString())
+        If TotalToReceive > 0 Then ProgressBar1.Value = Integer.Parse(Math.Truncate(Percentage).ToString())
     End Sub
     Private Sub client_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
         If IsNothing(e.Error) And Not e.Cancelled Then
@@ -95,6 +95,7 @@ Public Class Form1
     Private Sub StopNavigation(sender As Object, e As WebBrowserNavigatingEventArgs) Handles WebBrowser1.Navigating
         If AllowNavigation = False Then
             e.Cancel = True
+        Else
             AllowNavigation = False
         End If
     End Sub
