@@ -149,7 +149,7 @@ Public Class Form1
             Status = 1
         End If
     End Sub
-    Private Sub Timer1_Tick_1(sender As Object, e As EventArgs) Handles Timer1.Tick
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
         If Not Status = -1 Then
             Timer1.Stop()
             If Status = 0 Then Application.Exit()
