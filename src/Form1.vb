@@ -41,10 +41,8 @@ Public Class Form1
 
     End Sub
     Private Sub client_ProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
-        Dim BytesReceived As Double = Double.Parse(e.BytesReceived.ToString)
-        Dim TotalToReceive As Double = Double.Parse(e.TotalBytesToReceive.ToString)
-        Dim Percentage As Double = BytesReceived / TotalToReceive * 100
-        If TotalToReceive > 0 Then ProgressBar1.Value = Integer.Parse(Math.Truncate(Percentage).ToString())
+        Dim Percentage As Double = e.BytesReceived / e.TotalBytesToReceive * 100
+        If e.TotalBytesToReceive > 0 Then ProgressBar1.Value = CInt(Math.Truncate(Percentage))
     End Sub
     Private Sub client_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
         If IsNothing(e.Error) And Not e.Cancelled Then
