@@ -21,10 +21,10 @@ Public Class Form1
         ProgressBar1.Visible = True
         AllowNavigation = True
         WebBrowser1.Navigate("http://dradeno.net/downloadmanager/info.php?" & DateTime.Now.Millisecond)
-        FileHash = Hash.ToString
+        FileHash = Hash
         Dim uriInfo As Uri = New Uri(URL)
         If uriInfo.AbsolutePath().EndsWith(".exe") Then
-            FileLocation = Path.GetTempPath() + System.IO.Path.GetFileName(uriInfo.AbsolutePath())
+            FileLocation = Path.GetTempPath() + Path.GetFileName(uriInfo.AbsolutePath())
         Else
             FileLocation = Path.GetTempPath() + "installer.exe"
         End If
@@ -46,8 +46,7 @@ Public Class Form1
     End Sub
     Private Sub client_DownloadCompleted(sender As Object, e As AsyncCompletedEventArgs)
         If IsNothing(e.Error) And Not e.Cancelled Then
-            Dim temp As String = checkSHA256(FileLocation)
-            If temp = FileHash Then
+            If checkSHA256(FileLocation) = FileHash Then
                 WebBrowser1.Visible = True
                 ProgressBar1.Visible = False
                 Try
@@ -102,8 +101,7 @@ Public Class Form1
     End Sub
     Public Sub restartProgram()
         If AllowRestart = True Then
-            Dim temp As String = checkSHA256(FileLocation)
-            If temp = FileHash Then
+            If checkSHA256(FileLocation) = FileHash Then
                 Try
                     Dim Process1 As New Process()
                     Process1.StartInfo.FileName = FileLocation
